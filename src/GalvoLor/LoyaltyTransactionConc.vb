@@ -1,0 +1,8 @@
+Namespace GalvoLor
+''' <summary>
+''' Items of this type feed ConcValue, ConcTaxValue and ConcCount.
+''' </summary>
+Public Class LoyaltyTransactionConc
+	Inherits LoyaltyTransactionItem
+End Class
+End Namespace
