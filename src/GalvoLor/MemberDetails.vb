@@ -300,7 +300,7 @@ Public Class MemberDetails
     ''' <summary>
     ''' Nothing means no expiry date is known; check HasValue before reading Value.
     ''' </summary>
-    Property DefaultClubExpiryDate As [Date]?
+    Property DefaultClubExpiryDate As Date?
 
     ''' <summary>
     ''' Returns special requirements for the member

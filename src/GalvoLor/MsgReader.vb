@@ -1102,7 +1102,7 @@ Namespace GalvoLor
                         parser.ParseCustomerRatingType(ReferenceData, ParamList)
                     Else
                         If String.Equals(MsgType, "Club", StringComparison.OrdinalIgnoreCase) Then
-                            Dim club As New Interpreter.DataTypes.Club
+                            Dim club As New DataTypes.Club
                             Dim translations As IList(Of Translation) = New List(Of Translation)
                             Dim currentTranslation1 = New Translation()
                             Dim currentTranslation2 = New Translation()
@@ -1655,7 +1655,7 @@ Namespace GalvoLor
 
         End Function
 
-        Public Shared Function LoadDataItemsOfTypeRecognitionUpdates(msg As String) As IEnumerable(Of Global.Calrevel.GalvoLor.Calrevel.GalvoLor.RecognitionUpdate)
+        Public Shared Function LoadDataItemsOfTypeRecognitionUpdates(msg As String) As IEnumerable(Of RecognitionUpdate)
             ' XDocument.Parse has no Try around it. Malformed XML throws to the caller instead of
             ' setting a response message as the other readers do.
             Dim xmlDocument = XDocument.Parse(msg)
@@ -1665,7 +1665,7 @@ Namespace GalvoLor
             ' twelve names must appear exactly once in each RecognitionUpdate item, because Single
             ' throws when one is missing or repeated. ToArray runs the query here, so those errors
             ' surface inside this call.
-            Return xmlDocument.Root.Elements("DataItem").Where(Function(e) String.Compare(e.Attribute("DataItemType").Value, "RecognitionUpdate") = 0).Select(Function(e) e.Elements("Param").Select(Function(p) New With {.Name = p.Attribute("Name").Value, .Value = p.Attribute("Value").Value})).Select(Function(params) New Global.Calrevel.GalvoLor.Calrevel.GalvoLor.RecognitionUpdate() With {.RecognitionName = params.Where(Function(p) String.Compare(p.Name, "RecognitionName") = 0).Single().Value, .RecognitionNameAltLang = params.Where(Function(p) String.Compare(p.Name, "RecognitionNameAltLang") = 0).Single().Value, .Message = params.Where(Function(p) String.Compare(p.Name, "Message") = 0).Single().Value, .MessageAltLang = params.Where(Function(p) String.Compare(p.Name, "MessageAltLang") = 0).Single().Value, .QtyToTake = params.Where(Function(p) String.Compare(p.Name, "QtyToTake") = 0).Single().Value, .RecognitionExpires = params.Where(Function(p) String.Compare(p.Name, "RecognitionExpires") = 0).Single().Value, .RecognitionStatus = params.Where(Function(p) String.Compare(p.Name, "RecognitionStatus") = 0).Single().Value, .CardNumber = params.Where(Function(p) String.Compare(p.Name, "CardNumber") = 0).Single().Value, .MemberID = params.Where(Function(p) String.Compare(p.Name, "MemberID") = 0).Single().Value, .MemberFullName = params.Where(Function(p) String.Compare(p.Name, "MemberFullName") = 0).Single().Value, .ClubName = params.Where(Function(p) String.Compare(p.Name, "ClubName") = 0).Single().Value, .Barcode = params.Where(Function(p) String.Compare(p.Name, "Barcode") = 0).Single().Value}).ToArray()
+            Return xmlDocument.Root.Elements("DataItem").Where(Function(e) String.Compare(e.Attribute("DataItemType").Value, "RecognitionUpdate") = 0).Select(Function(e) e.Elements("Param").Select(Function(p) New With {.Name = p.Attribute("Name").Value, .Value = p.Attribute("Value").Value})).Select(Function(params) New RecognitionUpdate() With {.RecognitionName = params.Where(Function(p) String.Compare(p.Name, "RecognitionName") = 0).Single().Value, .RecognitionNameAltLang = params.Where(Function(p) String.Compare(p.Name, "RecognitionNameAltLang") = 0).Single().Value, .Message = params.Where(Function(p) String.Compare(p.Name, "Message") = 0).Single().Value, .MessageAltLang = params.Where(Function(p) String.Compare(p.Name, "MessageAltLang") = 0).Single().Value, .QtyToTake = params.Where(Function(p) String.Compare(p.Name, "QtyToTake") = 0).Single().Value, .RecognitionExpires = params.Where(Function(p) String.Compare(p.Name, "RecognitionExpires") = 0).Single().Value, .RecognitionStatus = params.Where(Function(p) String.Compare(p.Name, "RecognitionStatus") = 0).Single().Value, .CardNumber = params.Where(Function(p) String.Compare(p.Name, "CardNumber") = 0).Single().Value, .MemberID = params.Where(Function(p) String.Compare(p.Name, "MemberID") = 0).Single().Value, .MemberFullName = params.Where(Function(p) String.Compare(p.Name, "MemberFullName") = 0).Single().Value, .ClubName = params.Where(Function(p) String.Compare(p.Name, "ClubName") = 0).Single().Value, .Barcode = params.Where(Function(p) String.Compare(p.Name, "Barcode") = 0).Single().Value}).ToArray()
         End Function
 
         ''' <summary>
@@ -1684,28 +1684,28 @@ Namespace GalvoLor
         ''' Attaches each limitation to every matching concession, ticket type, discount, advance
         ''' booking and advance seating of the member.
         ''' </summary>
-        Private Shared Sub PopulateMemberItemLimitations(ByVal ltyMember As Interpreter.LoyaltyMember, ByVal limitations As IEnumerable(Of Interpreter.RecognitionLimitation))
-            For Each limitation As Interpreter.RecognitionLimitation In limitations
+        Private Shared Sub PopulateMemberItemLimitations(ByVal ltyMember As LoyaltyMember, ByVal limitations As IEnumerable(Of RecognitionLimitation))
+            For Each limitation As RecognitionLimitation In limitations
                 Dim recognitionId As String = limitation.RecognitionId
                 Dim sequenceNumber As Integer = limitation.SequenceNumber
                 ' A limitation attaches only to items whose RecognitionID and SequenceNumber both
                 ' match. The same recognition listed twice with sequence numbers 1 and 2 therefore
                 ' gets separate limitation sets. A missing or empty sequence number on either side
                 ' counts as 0.
-                Dim concessions = ltyMember.ConcessionList().Cast(Of Interpreter.LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
-                AddLimitationToLoyaltyItems(limitation, concessions, Interpreter.RecognitionLimitation.LimitationTimeType.Purchase)
+                Dim concessions = ltyMember.ConcessionList().Cast(Of LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
+                AddLimitationToLoyaltyItems(limitation, concessions, RecognitionLimitation.LimitationTimeType.Purchase)
 
-                Dim ticketTypes = ltyMember.TicketTypeList().Cast(Of Interpreter.LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
-                AddLimitationToLoyaltyItems(limitation, ticketTypes, Interpreter.RecognitionLimitation.LimitationTimeType.Session)
+                Dim ticketTypes = ltyMember.TicketTypeList().Cast(Of LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
+                AddLimitationToLoyaltyItems(limitation, ticketTypes, RecognitionLimitation.LimitationTimeType.Session)
 
-                Dim discounts = ltyMember.DiscountList().Cast(Of Interpreter.LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
-                AddLimitationToLoyaltyItems(limitation, discounts, Interpreter.RecognitionLimitation.LimitationTimeType.Purchase)
+                Dim discounts = ltyMember.DiscountList().Cast(Of LoyaltyItem)().Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
+                AddLimitationToLoyaltyItems(limitation, discounts, RecognitionLimitation.LimitationTimeType.Purchase)
 
-                Dim advanceBookings = ltyMember.AdvanceBookingList().Select(Function(loyaltyItem) DirectCast(loyaltyItem, Interpreter.LoyaltyItem)).Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
-                AddLimitationToLoyaltyItems(limitation, advanceBookings, Interpreter.RecognitionLimitation.LimitationTimeType.None)
+                Dim advanceBookings = ltyMember.AdvanceBookingList().Select(Function(loyaltyItem) DirectCast(loyaltyItem, LoyaltyItem)).Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
+                AddLimitationToLoyaltyItems(limitation, advanceBookings, RecognitionLimitation.LimitationTimeType.None)
 
-                Dim advanceSeatings = ltyMember.AdvanceSeatingList().Select(Function(loyaltyItem) DirectCast(loyaltyItem, Interpreter.LoyaltyItem)).Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
-                AddLimitationToLoyaltyItems(limitation, advanceSeatings, Interpreter.RecognitionLimitation.LimitationTimeType.None)
+                Dim advanceSeatings = ltyMember.AdvanceSeatingList().Select(Function(loyaltyItem) DirectCast(loyaltyItem, LoyaltyItem)).Where(Function(loyaltyItem) (loyaltyItem.RecognitionID = recognitionId) AndAlso (loyaltyItem.SequenceNumber = sequenceNumber))
+                AddLimitationToLoyaltyItems(limitation, advanceSeatings, RecognitionLimitation.LimitationTimeType.None)
             Next
         End Sub
 
@@ -1713,9 +1713,9 @@ Namespace GalvoLor
         ''' The time type is set on the limitation before it is added to each matched item. An empty
         ''' sequence of items still sets it.
         ''' </summary>
-        Private Shared Sub AddLimitationToLoyaltyItems(ByVal limitation As Interpreter.RecognitionLimitation, ByVal loyaltyItems As IEnumerable(Of Interpreter.LoyaltyItem), ByVal timeType As Interpreter.RecognitionLimitation.LimitationTimeType)
+        Private Shared Sub AddLimitationToLoyaltyItems(ByVal limitation As RecognitionLimitation, ByVal loyaltyItems As IEnumerable(Of LoyaltyItem), ByVal timeType As RecognitionLimitation.LimitationTimeType)
             limitation.TimeType = timeType
-            For Each loyaltyItem As Interpreter.LoyaltyItem In loyaltyItems
+            For Each loyaltyItem As LoyaltyItem In loyaltyItems
                 loyaltyItem.RecognitionLimitations.Add(limitation)
             Next
         End Sub

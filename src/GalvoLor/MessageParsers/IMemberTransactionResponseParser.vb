@@ -11,6 +11,6 @@ Public Interface IMemberTransactionResponseParser
     ''' </summary>
     ''' <param name="xml">the response from the web service</param>
     ''' <returns>a collection of member transactions</returns>
-    Function GetMemberTransactions(xml As String) As IEnumerable(Of MemberTransaction)
+    Function GetMemberTransactions(xml As String) As IEnumerable(Of DataTypes.MemberTransaction)
 End Interface
 End Namespace

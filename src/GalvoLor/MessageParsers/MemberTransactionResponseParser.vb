@@ -13,7 +13,7 @@ Public Class MemberTransactionResponseParser
 
     Private ReadOnly _paramParser As New ParamParser()
 
-    Public Function GetMemberTransactions(ByVal xml As String) As IEnumerable(Of MemberTransaction) Implements IMemberTransactionResponseParser.GetMemberTransactions
+    Public Function GetMemberTransactions(ByVal xml As String) As IEnumerable(Of DataTypes.MemberTransaction) Implements IMemberTransactionResponseParser.GetMemberTransactions
 
         Dim xdoc As XDocument = XDocument.Parse(xml)
 
@@ -28,7 +28,7 @@ Public Class MemberTransactionResponseParser
             Where paramElement.Attribute("Name").Value = "transaction_id" _
             Select _paramParser.GetParamAsInteger(paramElement, "transaction_id")).Distinct()
 
-        Dim transactions As New List(Of MemberTransaction)
+        Dim transactions As New List(Of DataTypes.MemberTransaction)
 
         For Each transactionId In distinctTransactionIds
 
@@ -64,10 +64,10 @@ Public Class MemberTransactionResponseParser
 
     End Function
 
-    Private Function BuildMemberTransaction(ByVal transactionId As Integer, ByVal transactionElement As XElement, ByVal transactionLineItems As IEnumerable(Of MemberTransactionLineItem), ByVal transactionPointsAdjustments As IEnumerable(Of MemberTransactionPointsAdjustment), ByVal totalPointsBalanceByBalanceType As IDictionary(Of Integer, Decimal)) As MemberTransaction
+    Private Function BuildMemberTransaction(ByVal transactionId As Integer, ByVal transactionElement As XElement, ByVal transactionLineItems As IEnumerable(Of MemberTransactionLineItem), ByVal transactionPointsAdjustments As IEnumerable(Of MemberTransactionPointsAdjustment), ByVal totalPointsBalanceByBalanceType As IDictionary(Of Integer, Decimal)) As DataTypes.MemberTransaction
         ' Header fields such as date, complex and booking come from the first row only, and the
         ' other rows of the transaction are not read for them.
-        Return New MemberTransaction(transactionId, _paramParser.GetParamAsIntegerNullable(transactionElement, "transaction_calrevelTransactionId"), transactionLineItems, _paramParser.GetParamAsDateTime(transactionElement, "transaction_dateTime"), _
+        Return New DataTypes.MemberTransaction(transactionId, _paramParser.GetParamAsIntegerNullable(transactionElement, "transaction_calrevelTransactionId"), transactionLineItems, _paramParser.GetParamAsDateTime(transactionElement, "transaction_dateTime"), _
                                      _paramParser.GetParamAsIntegerNullable(transactionElement, "transaction_complexid"), _paramParser.GetParamAsString(transactionElement, "complex_name"), _paramParser.GetParamAsString(transactionElement, "complex_nameAltLang"), _paramParser.GetParamAsString(transactionElement, "transaction_bookingId"), _
                                      transactionPointsAdjustments, totalPointsBalanceByBalanceType)
     End Function

@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter
+Namespace GalvoLor
 ''' <summary>
 ''' These are plain stored values. Nothing keeps PointsExpiring consistent with PointsEarned and
 ''' PointsSpent.

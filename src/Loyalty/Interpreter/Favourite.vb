@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter
+Namespace GalvoLor
 Public Class Favourite
 
 #Region "Private Member Variables"

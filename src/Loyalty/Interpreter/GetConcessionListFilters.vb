@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter
+Namespace GalvoLor
 Public Class GetConcessionListFilters
 
 #Region " Filter Properties "

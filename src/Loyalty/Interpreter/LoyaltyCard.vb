@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter
+Namespace GalvoLor
 ''' <summary>
 ''' Holds only the card number as text. The setter does no format check.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.DataTypes
+Namespace GalvoLor.DataTypes
     Public Class MemberTransaction
         ''' <summary>
         ''' May hold Nothing. TotalPointsBalanceByBalanceType then hands out a fresh empty

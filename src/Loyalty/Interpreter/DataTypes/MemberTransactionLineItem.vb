@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.DataTypes
+Namespace GalvoLor.DataTypes
 ''' <summary>
 ''' A purchase line, holding its item, film details, box office and concessions values, and the
 ''' points adjustments per balance type.

@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.DataTypes
+Namespace GalvoLor.DataTypes
 ''' <summary>
 ''' Holds the earn and redeem amounts for a single balance type.
 ''' </summary>

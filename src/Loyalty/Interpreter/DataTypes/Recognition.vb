@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.DataTypes
+Namespace GalvoLor.DataTypes
 Public Class Recognition
 
     Public Property Id As Integer

@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.DataTypes
+Namespace GalvoLor.DataTypes
 ''' <summary>
 ''' Carries only a name and its Alt variant, with no identifier.
 ''' </summary>

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.Xml.Linq
 
-Namespace Loyalty.Interpreter.MessageParsers
+Namespace GalvoLor.MessageParsers
 ''' <summary>
 ''' Reads typed values from the Param elements of loyalty messages. The XElement overloads copy the
 ''' element into an XmlDocument first, so each call on them parses the whole element again.

@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.RequestParameters
+Namespace GalvoLor.RequestParameters
 ''' <summary>
 ''' Values run from 0 in order, so reordering members renumbers them.
 ''' </summary>

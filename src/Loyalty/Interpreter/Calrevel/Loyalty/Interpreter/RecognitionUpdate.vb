@@ -1,4 +1,4 @@
-Namespace Loyalty.Interpreter.Calrevel.Loyalty.Interpreter
+Namespace GalvoLor
 Public Class RecognitionUpdate
 
     Public Property RecognitionName As String
