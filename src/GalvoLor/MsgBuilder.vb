@@ -1264,6 +1264,12 @@ Namespace GalvoLor
         sbParams.Append("|")
         mstrRequestDelimParams = sbParams.ToString
 
+        mstbRequestDataItemNodes = New System.Text.StringBuilder
+        Using strw As New System.IO.StringWriter(mstbRequestDataItemNodes)
+          Using xmlw As New System.Xml.XmlTextWriter(strw)
+
+            xmlw.WriteStartElement("CalrevelDataNode")
+
         ' Build the Transaction Items
         For Each lti As LoyaltyTransactionItem In .TransItems
 
@@ -1330,19 +1336,13 @@ Namespace GalvoLor
 
           End If
 
-          mstbRequestDataItemNodes = New System.Text.StringBuilder
-          Using strw As New System.IO.StringWriter(mstbRequestDataItemNodes)
-            Using xmlw As New System.Xml.XmlTextWriter(strw)
-
-              xmlw.WriteStartElement("CalrevelDataNode")
-
               ' Build DataItemNodes
               _xmlConstructor.BuildDataItem("Item", aryItem, xmlw)
+        Next
 
               xmlw.WriteEndElement()
             End Using
           End Using
-        Next
 
       End With
 
