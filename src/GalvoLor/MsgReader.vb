@@ -917,7 +917,7 @@ Namespace GalvoLor
                 End If
             Next
 
-            FoundFaveStore = True
+            FoundFaveStore = False
             ' Marks only the first complex whose ID matches PreferredComplex, then stops.
             For Each store As PreferredComplex In LoyaltyMember.PreferredComplexList
                 If store.ComplexID = LoyaltyMember.PreferredComplex Then
@@ -1711,11 +1711,11 @@ Namespace GalvoLor
 
         ''' <summary>
         ''' The time type is set on the limitation before it is added to each matched item. An empty
-        ''' sequence of items still sets it.
+        ''' sequence of items leaves it as it was.
         ''' </summary>
         Private Shared Sub AddLimitationToLoyaltyItems(ByVal limitation As RecognitionLimitation, ByVal loyaltyItems As IEnumerable(Of LoyaltyItem), ByVal timeType As RecognitionLimitation.LimitationTimeType)
-            limitation.TimeType = timeType
             For Each loyaltyItem As LoyaltyItem In loyaltyItems
+                limitation.TimeType = timeType
                 loyaltyItem.RecognitionLimitations.Add(limitation)
             Next
         End Sub
