@@ -188,6 +188,8 @@ Public Class RequestTests
         Assert.Equal("", builder.RequestDelimParams)
         builder.BuildGetNextCardNumber(GetNextCardNumberRequestParameters.FromDefaultFactory(3, "ACT", "en"))
         Assert.Equal("|ClubID|3|ActivateItemCode|ACT|LangIETFCode|en|", builder.RequestDelimParams)
+        builder.BuildGetNextCardNumber(GetNextCardNumberRequestParameters.FromDefaultFactory(Nothing, "ACT", "en"))
+        Assert.Equal("|ActivateItemCode|ACT|LangIETFCode|en|", builder.RequestDelimParams)
         builder.BuildGetNextCardNumber(GetNextCardNumberRequestParameters.FromDefaultFactory(Nothing, Nothing, "en"))
         Assert.Equal("|LangIETFCode|en|", builder.RequestDelimParams)
     End Sub

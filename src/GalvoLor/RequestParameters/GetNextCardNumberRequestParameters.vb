@@ -27,11 +27,15 @@ Public Class GetNextCardNumberRequestParameters
         Dim sbParams As New StringBuilder
 
         If ClubId.HasValue Then
-            ' Each segment ends with a pipe. The ClubID segment also starts with one.
+            ' Each segment ends with a pipe. Whichever segment comes first also starts with one.
             sbParams.AppendFormat("|ClubID|{0}|", Me.ClubId)
         End If
 
         If Not String.IsNullOrEmpty(Me.ActivateItemCode) Then
+            ' Adds the leading pipe when the ActivateItemCode segment is the first one written.
+            If sbParams.Length < 1 Then
+                sbParams.Append("|")
+            End If
             sbParams.AppendFormat("ActivateItemCode|{0}|", Me.ActivateItemCode)
         End If
 
