@@ -56,6 +56,7 @@ Public Class ReferenceDataTests
         Dim message As String = ""
         Dim member = MsgReader.LoadMemberData(Reply("MbrData",
             Item("Recognition", "ItemGroup", "Box Office", "RecogID", "11", "ItemNumber", "I11", "LatestDateTimeAvailable", "20000101"),
+            Item("Limitation", "RecogID", "11"),
             Item("Limitation", "RecogID", "11", "TimeRange", "TR1")), code, message)
         Dim offered = Function(session As Date) member.GetTicketTypeListForMember(session, Date.Now, "", "", "", "", LoyaltyMember.SortType.None).Count
         Assert.Equal(1, offered(New Date(2026, 6, 1, 18, 0, 0)))

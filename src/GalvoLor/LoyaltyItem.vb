@@ -688,8 +688,8 @@ Public Class LoyaltyItem
             End If
 
             ' With a branded time range, matching any of its windows accepts without the item's
-            ' own date and day checks. Without one, IsValidAtTime decides and a False ends the
-            ' search; later limitations are not tried.
+            ' own date and day checks. Without one, IsValidAtTime decides; on False the search goes
+            ' on with the next limitation.
             If limitation.TimeRange <> "" Then
                 ' Date must fall within a branded time range.
                 ' Check if date is within any of the time ranges for the given branded time range.
@@ -715,7 +715,7 @@ Public Class LoyaltyItem
                     Return True
                 Else
                     ' item is not available according to this limitation.
-                    Return False
+                    Continue For
                 End If
             End If
         Next
