@@ -16,6 +16,19 @@ Friend Module Replies
         Return element
     End Function
 
+    ''' <summary>Runs the action under a culture whose decimal separator is a comma.</summary>
+    Sub UnderCommaCulture(action As Action)
+        Dim culture = Globalization.CultureInfo.CurrentCulture
+        Dim comma = CType(Globalization.CultureInfo.InvariantCulture.Clone(), Globalization.CultureInfo)
+        comma.NumberFormat.NumberDecimalSeparator = ","
+        Globalization.CultureInfo.CurrentCulture = comma
+        Try
+            action()
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
     Function Params(dataNode As String, dataItemType As String) As IEnumerable(Of String)
         Return XElement.Parse(dataNode).Elements("DataItem").Where(Function(i) i.@DataItemType = dataItemType).
             Select(Function(i) String.Join(",", i.Elements("Param").Select(Function(p) p.@Name & "=" & p.Value)))

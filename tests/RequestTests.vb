@@ -176,8 +176,8 @@ Public Class RequestTests
         builder.BuildTransPts(PointsTransactionRequestParameters.FromDefaultFactory("M1", "C1", New Date(2026, 1, 2), "L1", "T9", "P1", "PT", "PS", "PR", "PM", 10D, True, 3, "note"))
         Assert.Equal("TRANSPTS", builder.RequestType)
         Assert.Equal("|MemberID|M1|MemberCardNumber|C1|TransactionDate|20260102000000|LocationCode|L1|TransNo|T9|PointID|P1|PointTypeCode|PT|PointSourceCode|PS|PointReportingTypeCode|PR|PointMetaDataCode|PM|Points|10|CheckAlreadyGiven|YES|BalanceTypeID|3|ManualNote|note|", builder.RequestDelimParams)
-        builder.BuildTransPts(PointsTransactionRequestParameters.FromBalanceTypeFactory("M1", 2, Nothing, 10D, "T", "", "", "", ""))
-        Assert.Equal("|MemberID|M1|PointTypeCode|T|Points|10|CheckAlreadyGiven|NO|BalanceTypeID|2|", builder.RequestDelimParams)
+        UnderCommaCulture(Sub() builder.BuildTransPts(PointsTransactionRequestParameters.FromBalanceTypeFactory("M1", 2, Nothing, 10.5D, "T", "", "", "", "")))
+        Assert.Equal("|MemberID|M1|PointTypeCode|T|Points|10.5|CheckAlreadyGiven|NO|BalanceTypeID|2|", builder.RequestDelimParams)
     End Sub
 
     <Fact>
@@ -217,13 +217,13 @@ Public Class RequestTests
     Public Sub TransUpdate_WritesEveryItemInOneDataNode()
         Dim trans As New LoyaltyTransaction With {.MembershipID = "M1", .CardNumber = "C1", .TransactionNo = 7, .BookingId = "B1"}
         trans.TransItems.Add(New LoyaltyTransactionTicket With {.ItemCode = "T1", .QtyTaken = 2, .FilmID = "F1", .ItemValue = 25D, .ItemTaxValue = 2D, .Showtime = New Date(2026, 1, 2, 19, 30, 0)})
-        trans.TransItems.Add(New LoyaltyTransactionConc With {.ItemCode = "P1", .QtyTaken = 1, .ItemValue = 4D, .RecognitionID = 11})
+        trans.TransItems.Add(New LoyaltyTransactionConc With {.ItemCode = "P1", .QtyTaken = 1, .ItemValue = 4.5D, .RecognitionID = 11})
         trans.TransItems.Add(New LoyaltyTransactionDiscount With {.ItemCode = "D1", .QtyTaken = 1, .ItemValue = 3D})
         Dim builder As New MsgBuilder
-        builder.BuildTransUpdate(trans)
+        UnderCommaCulture(Sub() builder.BuildTransUpdate(trans))
 
         Assert.Equal("TRANSUPD", builder.RequestType)
-        Assert.Contains("|TotalTicketValue|25|TotalTicketTaxValue|2|TotalConcValue|4|TotalConcTaxValue|0|TotalTicketCount|2|TotalConcCount|1|AllowDuplicateNo|N|BookingId|B1|", builder.RequestDelimParams)
+        Assert.Contains("|TotalTicketValue|25|TotalTicketTaxValue|2|TotalConcValue|4.5|TotalConcTaxValue|0|TotalTicketCount|2|TotalConcCount|1|AllowDuplicateNo|N|BookingId|B1|", builder.RequestDelimParams)
         Assert.Equal({"ItemGroup=,ItemCode=T1,Qty=2,RecognitionId=,FilmID=F1,FilmFormat=,SessionShowTime=20260102193000,SessionEndTime=",
                       "ItemGroup=,ItemCode=P1,Qty=1,RecognitionId=11",
                       "ItemGroup=,ItemCode=D1,Qty=1,RecognitionId="}, Params(builder.RequestDataItemNodes, "Item"))

@@ -1248,12 +1248,12 @@ Namespace GalvoLor
         ' and Their values
 
         ' Get the TotalTicket Value
-        sbParams.Append("|TotalTicketValue|" & .TicketValue)
-        sbParams.Append("|TotalTicketTaxValue|" & .TicketTaxValue)
+        sbParams.Append("|TotalTicketValue|" & .TicketValue.ToString(Globalization.CultureInfo.InvariantCulture))
+        sbParams.Append("|TotalTicketTaxValue|" & .TicketTaxValue.ToString(Globalization.CultureInfo.InvariantCulture))
 
         ' Get the Concession Value
-        sbParams.Append("|TotalConcValue|" & .ConcValue)
-        sbParams.Append("|TotalConcTaxValue|" & .ConcTaxValue)
+        sbParams.Append("|TotalConcValue|" & .ConcValue.ToString(Globalization.CultureInfo.InvariantCulture))
+        sbParams.Append("|TotalConcTaxValue|" & .ConcTaxValue.ToString(Globalization.CultureInfo.InvariantCulture))
 
         ' Get the Ticket count
         sbParams.Append("|TotalTicketCount|" & .TicketCount)

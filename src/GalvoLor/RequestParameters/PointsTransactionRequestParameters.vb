@@ -139,9 +139,9 @@ Public Class PointsTransactionRequestParameters
             sbParameters.Append("|PointMetaDataCode|" + PointMetaDataCode)
         End If
 
-        ' Points is always written, zero included. Decimal.ToString uses the current culture, so
-        ' the decimal separator follows the thread culture.
-        sbParameters.Append("|Points|" + Points.ToString())
+        ' Points is always written, zero included, with a dot as the decimal separator whatever
+        ' the thread culture.
+        sbParameters.Append("|Points|" + Points.ToString(Globalization.CultureInfo.InvariantCulture))
         ' IIf returns Object, so ToString is needed to concatenate.
         sbParameters.Append("|CheckAlreadyGiven|" + IIf(CheckAlreadyGiven, "YES", "NO").ToString())
 
