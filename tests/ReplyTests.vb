@@ -154,6 +154,7 @@ Public Class ParserTests
         Assert.True(refund.IsRefund)
         Assert.False(refund.ContainsBoxOfficeItems)
         Assert.Equal(ItemGroupType.Unknown, refund.LineItems.Single().Item.ItemGroupType)
+        UnderCommaCulture(Sub() Assert.Equal(12.5, New ParamParser().GetParamAsDouble(Row("BoxOfficeValue", "12.50"), "BoxOfficeValue")))
     End Sub
 
     <Fact>

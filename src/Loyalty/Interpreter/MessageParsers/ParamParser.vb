@@ -146,8 +146,8 @@ Public Class ParamParser
 
         Dim number As Double
 
-        ' The current culture's number format is used here.
-        If Double.TryParse(textValue, number) Then
+        ' The invariant culture's number format is used here, as for decimals.
+        If Double.TryParse(textValue, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture, number) Then
             Return number
         End If
 
