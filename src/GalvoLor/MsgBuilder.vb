@@ -1379,7 +1379,8 @@ Namespace GalvoLor
 
       If MemberID <> String.Empty Then
         sbParams.Append("|MembershipID|" & MemberID)
-        sbParams.Append("|UserID|" & MemberID)
+        ' The member ID stands in for a user ID that is not given.
+        If UserID = String.Empty Then sbParams.Append("|UserID|" & MemberID)
       End If
 
       If UserID <> String.Empty Then

@@ -30,6 +30,8 @@ Public Class Favourite
 
         If Not obj Is Nothing AndAlso TypeOf obj Is Favourite Then
             strFavouriteID = CType(obj, Favourite).FavouriteID
+        Else
+            Return False
         End If
         Return String.Equals(mstrFavouriteId, strFavouriteID)
     End Function
