@@ -65,7 +65,7 @@ Public Class LoyaltyMember
     Private mstrPin As String = ""
     Private mstrClubID As String = ""
     Private mstrExternalID As String = ""
-    Private mstrMailngFrequency As String = ""
+    Private mstrMailingFrequency As String = ""
 
     Private mlstGenres As New ArrayList
     Private mlstPreferences As New ArrayList
@@ -626,22 +626,22 @@ Public Class LoyaltyMember
     End Property
     Public Property MailingFrequency() As String
         Get
-            Return mstrMailngFrequency
+            Return mstrMailingFrequency
         End Get
         Set(ByVal Value As String)
             ' Nothing becomes an empty string here so that ToUpper cannot throw.
-            Dim sg = If(Value Is Nothing, String.Empty, Value)
+            Dim frequency = If(Value Is Nothing, String.Empty, Value)
             ' The match ignores case and the stored value is normalised. Example: "weekly" is
             ' stored as "Weekly", while "daily", "" or Nothing are stored as "".
-            Select Case sg.ToUpper
+            Select Case frequency.ToUpper
                 Case "WEEKLY"
-                    mstrMailngFrequency = "Weekly"
+                    mstrMailingFrequency = "Weekly"
                 Case "FORTNIGHTLY"
-                    mstrMailngFrequency = "Fortnightly"
+                    mstrMailingFrequency = "Fortnightly"
                 Case "MONTHLY"
-                    mstrMailngFrequency = "Monthly"
+                    mstrMailingFrequency = "Monthly"
                 Case Else
-                    mstrMailngFrequency = ""
+                    mstrMailingFrequency = ""
             End Select
         End Set
     End Property
@@ -1028,14 +1028,14 @@ Public Class LoyaltyMember
     ''' </summary>
     Public Function GetAdvanceSeatingListForMember(ByVal cinemaSite As String, ByVal cinemaOperator As String, ByVal movieCode As String, ByVal movieFormatCode As String) As List(Of AdvanceSeating)
         Dim lstAdvanceSeatings As New List(Of AdvanceSeating)
-        For Each adb As AdvanceSeating In Me.AdvanceSeatingList
-            Dim hasRecognitionLimitations As Boolean = adb.RecognitionLimitations.Count > 0
+        For Each ads As AdvanceSeating In Me.AdvanceSeatingList
+            Dim hasRecognitionLimitations As Boolean = ads.RecognitionLimitations.Count > 0
             If hasRecognitionLimitations Then
-                If adb.RecognitionIsAvailableForMember(Nothing, Nothing, cinemaSite, cinemaOperator, movieCode, movieFormatCode) Then
-                    lstAdvanceSeatings.Add(adb)
+                If ads.RecognitionIsAvailableForMember(Nothing, Nothing, cinemaSite, cinemaOperator, movieCode, movieFormatCode) Then
+                    lstAdvanceSeatings.Add(ads)
                 End If
             Else
-                lstAdvanceSeatings.Add(adb)
+                lstAdvanceSeatings.Add(ads)
             End If
         Next
         Return lstAdvanceSeatings

@@ -160,7 +160,7 @@ Public Class LoyaltyReferenceData
                     ByVal TextName As String, _
                     ByVal TextValue As String, _
                     ByVal TextValueAlt As String, _
-                    ByVal GoupIDName As String, _
+                    ByVal GroupIDName As String, _
                     ByVal GroupIDValue As String)
 
                 Me.mstrIDName = IDName
@@ -168,7 +168,7 @@ Public Class LoyaltyReferenceData
                 Me.mstrTextName = TextName
                 Me.mstrTextValue = TextValue
                 Me.mstrTextValueAlt = TextValueAlt
-                Me.mstrGroupIDName = GoupIDName
+                Me.mstrGroupIDName = GroupIDName
                 Me.mstrGroupIDValue = GroupIDValue
 
             End Sub

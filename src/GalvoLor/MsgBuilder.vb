@@ -920,7 +920,7 @@ Namespace GalvoLor
                                             ByVal ComplexId As String)
 
       Dim sbParams As New System.Text.StringBuilder
-      Dim sbItemValues As Microsoft.VisualBasic.Collection
+      Dim aryItemValues As Microsoft.VisualBasic.Collection
       Dim strw As System.IO.StringWriter
       Dim xmlw As System.Xml.XmlTextWriter
 
@@ -935,47 +935,47 @@ Namespace GalvoLor
 
       mstrRequestDelimParams = sbParams.ToString
 
-      sbItemValues = New Microsoft.VisualBasic.Collection
-      sbItemValues.Add("ItemGroup")
+      aryItemValues = New Microsoft.VisualBasic.Collection
+      aryItemValues.Add("ItemGroup")
       If Not ItemGroup Is Nothing Then
-        sbItemValues.Add(ItemGroup)
+        aryItemValues.Add(ItemGroup)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
-      sbItemValues.Add("ItemClass")
+      aryItemValues.Add("ItemClass")
       If Not ItemClass Is Nothing Then
-        sbItemValues.Add(ItemClass)
+        aryItemValues.Add(ItemClass)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
-      sbItemValues.Add("ItemCode")
+      aryItemValues.Add("ItemCode")
       If Not ItemCode Is Nothing Then
-        sbItemValues.Add(ItemCode)
+        aryItemValues.Add(ItemCode)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
-      sbItemValues.Add("Qty")
+      aryItemValues.Add("Qty")
       If Qty <> 0 Then
-        sbItemValues.Add(Qty)
+        aryItemValues.Add(Qty)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
-      sbItemValues.Add("RecognitionId")
+      aryItemValues.Add("RecognitionId")
       If RecognitionId IsNot Nothing Then
-        sbItemValues.Add(RecognitionId)
+        aryItemValues.Add(RecognitionId)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
-      sbItemValues.Add("ComplexId")
+      aryItemValues.Add("ComplexId")
       If ComplexId IsNot Nothing Then
-        sbItemValues.Add(ComplexId)
+        aryItemValues.Add(ComplexId)
       Else
-        sbItemValues.Add(String.Empty)
+        aryItemValues.Add(String.Empty)
       End If
 
       mstbRequestDataItemNodes = New System.Text.StringBuilder
@@ -984,7 +984,7 @@ Namespace GalvoLor
 
       xmlw.WriteStartElement("CalrevelDataNode")
 
-      _xmlConstructor.BuildDataItem("Item", sbItemValues, xmlw)
+      _xmlConstructor.BuildDataItem("Item", aryItemValues, xmlw)
 
       xmlw.WriteEndElement()
 

@@ -575,13 +575,13 @@ Namespace GalvoLor
                             LoyaltyMember.MessageList.Add(CurrentMessage)
                         Case "recognition"
                             ' All recognition types must have an ItemGroup
-                            Dim cGroupIdElement = CType(DataItemElement.SelectSingleNode("Param[@Name='ItemGroup']"), XmlElement)
-                            If cGroupIdElement Is Nothing Then
+                            Dim itemGroupElement = CType(DataItemElement.SelectSingleNode("Param[@Name='ItemGroup']"), XmlElement)
+                            If itemGroupElement Is Nothing Then
                                 ResponseMsg = "Invalid Loyalty Message Content: The 'ItemGroup' param is missing from the Recognition entity."
                                 ResponseCode = -1
                                 Return Nothing
                             End If
-                            Select Case cGroupIdElement.InnerText.ToLower()
+                            Select Case itemGroupElement.InnerText.ToLower()
                                 Case "boxoffice", "box office", "box"
                                     ParsedRecognition = New TicketType()
                                 Case "concession", "concessions"
@@ -1071,11 +1071,11 @@ Namespace GalvoLor
                                     Case "membershipprogramname"
                                         _program.Name = programParam.InnerText
                                     Case "renewalperiod"
-                                        Dim periond As Int32
+                                        Dim period As Int32
                                         _program.RenewalPeriod = Nothing
                                         ' RenewalPeriod is left as Nothing when the text is not a
                                         ' whole Int32.
-                                        If Int32.TryParse(programParam.InnerText, periond) Then _program.RenewalPeriod = periond
+                                        If Int32.TryParse(programParam.InnerText, period) Then _program.RenewalPeriod = period
                                     Case "renewalperiodunit"
                                         _program.RenewalPeriodUnit = programParam.InnerText
                                 End Select
@@ -1451,14 +1451,14 @@ Namespace GalvoLor
         ''' Convenience overload. The user-friendly message is discarded.
         ''' </summary>
         Public Shared Sub ActivateMember(Msg As String, ByRef ResponseCode As Integer, ByRef ResponseMsg As String)
-            Dim UserFiendlyErrorMessage As String = String.Empty
-            ActivateMember(Msg, ResponseCode, ResponseMsg, UserFiendlyErrorMessage)
+            Dim UserFriendlyErrorMessage As String = String.Empty
+            ActivateMember(Msg, ResponseCode, ResponseMsg, UserFriendlyErrorMessage)
         End Sub
 
         ''' <summary>
         ''' Reads an activation reply. Only the code and the two descriptions are taken from it.
         ''' </summary>
-        Public Shared Sub ActivateMember(Msg As String, ByRef ResponseCode As Integer, ByRef ResponseMsg As String, ByRef UserFiendlyErrorMessage As String)
+        Public Shared Sub ActivateMember(Msg As String, ByRef ResponseCode As Integer, ByRef ResponseMsg As String, ByRef UserFriendlyErrorMessage As String)
             Dim XmlDoc As New XmlDocument
             Dim Locator As Integer
             Dim Auxcode As Integer
@@ -1501,7 +1501,7 @@ Namespace GalvoLor
                                         ResponseCode = -1
                                     End If
                                 Case "responsedesc"
-                                    UserFiendlyErrorMessage = ParamValue
+                                    UserFriendlyErrorMessage = ParamValue
                                 Case "responsedescbase"
                                     ResponseMsg = ParamValue
                             End Select
@@ -1513,7 +1513,7 @@ Namespace GalvoLor
             ' ResponseMsg is not cleared on entry. A value passed in is kept when the reply has no
             ' ResponseDescBase.
             If String.IsNullOrEmpty(ResponseMsg) Then
-                ResponseMsg = UserFiendlyErrorMessage
+                ResponseMsg = UserFriendlyErrorMessage
             End If
 
         End Sub

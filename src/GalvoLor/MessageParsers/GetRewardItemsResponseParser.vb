@@ -67,12 +67,12 @@ Public Class GetRewardItemsResponseParser
 
                 ' A missing recognition_totalAvailable is stored as 0, so callers cannot tell
                 ' "none left" from "not sent".
-                Dim totalAvailABLE = _paramParser.GetParamAsIntegerNullable(dataItem, "recognition_totalAvailable")
+                Dim totalAvailable = _paramParser.GetParamAsIntegerNullable(dataItem, "recognition_totalAvailable")
 
-                If Not totalAvailABLE.HasValue Then
+                If Not totalAvailable.HasValue Then
                     recognition.TotalAvailable = 0
                 Else
-                    recognition.TotalAvailable = totalAvailABLE.Value
+                    recognition.TotalAvailable = totalAvailable.Value
                 End If
 
                 recognition.RecognitionTypeName = _paramParser.GetParamAsString(dataItem, "RecogType")
@@ -174,7 +174,7 @@ Public Class GetRewardItemsResponseParser
 
     Public Function GetItemGroups(ByVal xmlString As String) As IList(Of ItemGroup)
 
-        Dim itemClasses As New List(Of ItemGroup)
+        Dim itemGroups As New List(Of ItemGroup)
 
         Dim _paramParser As New ParamParser()
 
@@ -199,7 +199,7 @@ Public Class GetRewardItemsResponseParser
                     itemGroup.NameAlt = _paramParser.GetParamAsString(dataItem, "ItemGroupAltLang")
 
                     distinct.Add(itemGroup.Name, itemGroup)
-                    itemClasses.Add(itemGroup)
+                    itemGroups.Add(itemGroup)
 
                 End If
 
@@ -207,7 +207,7 @@ Public Class GetRewardItemsResponseParser
 
         Next
 
-        Return itemClasses
+        Return itemGroups
     End Function
 
 
@@ -216,7 +216,7 @@ Public Class GetRewardItemsResponseParser
     '    <Param Name="RewardTypeAltLang" Type="str">Bhtho_Name</Param>
     Public Function GetRecognitionTypes(ByVal xmlString As String) As IList(Of RecognitionType)
 
-        Dim itemClasses As New List(Of RecognitionType)
+        Dim recognitionTypes As New List(Of RecognitionType)
         Dim _paramParser As New ParamParser()
 
         Dim xmlDoc As New XmlDocument()
@@ -242,7 +242,7 @@ Public Class GetRewardItemsResponseParser
                     recognitionTypeItem.NameAlt = _paramParser.GetParamAsString(dataItem, "RecogTypeAltLang")
 
                     distinct.Add(recognitionTypeItem.Name, recognitionTypeItem)
-                    itemClasses.Add(recognitionTypeItem)
+                    recognitionTypes.Add(recognitionTypeItem)
 
                 End If
 
@@ -250,7 +250,7 @@ Public Class GetRewardItemsResponseParser
 
         Next
 
-        Return itemClasses
+        Return recognitionTypes
     End Function
 
 End Class
