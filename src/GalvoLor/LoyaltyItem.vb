@@ -506,9 +506,8 @@ Public Class LoyaltyItem
     ''' OverflowException; at scale 2 that caps the value near 21.4 million.
     ''' </summary>
     Friend Function CalrevelRound(ByVal [Value] As Decimal, ByVal CcyScale As Short) As Decimal
-        Dim decValue As Int32 = CInt(Int(CDec([Value] * 10 ^ CcyScale + 0.5)))
-        Dim decAnswer As Decimal = decValue / 10 ^ CcyScale
-        Return decAnswer
+        Dim intValue As Int32 = CInt(Int(CDec([Value] * 10 ^ CcyScale + 0.5)))
+        Return intValue / 10 ^ CcyScale
     End Function
 
     ''' <summary>

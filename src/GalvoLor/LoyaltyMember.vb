@@ -1055,19 +1055,15 @@ Public Class LoyaltyMember
     End Function
 
     Public Function GetDefaultBalanceType() As BalanceType
-        ' DirectCast only gives Nothing the BalanceType type, so that later assignments and the
-        ' return are typed.
-        Dim defaultBalanceType = DirectCast(Nothing, BalanceType)
         ' The BalanceList setter accepts Nothing, so this guard is needed. The other list filters
         ' do not have it and would throw on a Nothing list.
-        If Me.BalanceList Is Nothing Then Return defaultBalanceType
+        If Me.BalanceList Is Nothing Then Return Nothing
         ' Cast throws InvalidCastException if any element is not a BalanceType. An empty list
         ' yields Nothing.
         Dim lstBalanceType = Me.BalanceList.Cast(Of BalanceType)().ToList
         ' Returns the first balance flagged IsDefault if several are. Returns Nothing when none is
         ' flagged.
-        defaultBalanceType = lstBalanceType.FirstOrDefault(Function(bt) bt.IsDefault)
-        Return defaultBalanceType
+        Return lstBalanceType.FirstOrDefault(Function(bt) bt.IsDefault)
     End Function
 
 #End Region

@@ -137,7 +137,7 @@ Public Class MemberSearchDetails
             Else
                 ' Enum.Parse here is case-sensitive and throws ArgumentException for a name that
                 ' is not in MemberSearchReturnFormat.
-                Return CType(CInt(System.Enum.Parse(GetType(MemberSearchReturnFormat), mstrReturnFormat)), MemberSearchReturnFormat)
+                Return CType(System.Enum.Parse(GetType(MemberSearchReturnFormat), mstrReturnFormat), MemberSearchReturnFormat)
             End If
         End Get
         Set(ByVal Value As MemberSearchReturnFormat)

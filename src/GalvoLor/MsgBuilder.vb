@@ -445,7 +445,6 @@ Namespace GalvoLor
       End If
 
       mstrRequestDelimParams = sbParams.ToString
-      sbParams = Nothing
     End Sub
 
     ''' <summary>

@@ -120,7 +120,7 @@ Public Class MemberTransactionResponseParser
 
             ' Item, movie and value fields come from the first row of the line item, while its
             ' points adjustments come from all of its rows.
-            transactionLineItems.Add(BuildMemberTransactionLineItem(currentLineItemId, transactionLineItemElements.First, pointsAdjustmentsForLineItem))
+            transactionLineItems.Add(BuildMemberTransactionLineItem(currentLineItemId, firstTransactionLineItemElement, pointsAdjustmentsForLineItem))
 
         Next
 
@@ -145,10 +145,9 @@ Public Class MemberTransactionResponseParser
         Dim pointsAdjustmentElements As IList(Of XElement) = New List(Of XElement)
 
         For Each el In transactionElements
-            Dim currentEl = el
             ' Rows that carry a line item number are left to that line item, so no row's points
             ' are counted at both the transaction and the line level.
-            If Not (From pointsAdjustmentElement In currentEl.Elements("Param") Where pointsAdjustmentElement.Attribute("Name").Value = "transactionItem_lineItemCount").Any Then
+            If Not (From pointsAdjustmentElement In el.Elements("Param") Where pointsAdjustmentElement.Attribute("Name").Value = "transactionItem_lineItemCount").Any Then
                 pointsAdjustmentElements.Add(el)
             End If
 
