@@ -174,7 +174,7 @@ Namespace GalvoLor
 
         ' 2011-05-09 Only send date of birth if a valid date
         'SL-1317 Assume that all members have a supplied DOB on enrolment rather than risk sending invalid or missing values that skew the data
-        If .DateOfBirth > New Date("1900", "1", "1") Then
+        If .DateOfBirth > MsgReader.NullDate Then
           sbParams.Append("|MemberBirthdayDate|" & IIf(.DateOfBirth.Day.ToString.Length = 1, "0" & .DateOfBirth.Day, .DateOfBirth.Day))
           sbParams.Append("|MemberBirthdayMonth|" & .DateOfBirth.Month)
           sbParams.Append("|MemberCenturyOfBirth|" & .DateOfBirth.Year.ToString.Substring(0, 2))

@@ -18,7 +18,7 @@ Namespace GalvoLor.MessageBuilders
             rv.MsgParamListParameters.Add("TransNo", transNo.ToString)
             ' A 14-digit, 24-hour local time with no separators or zone. For example, 19:30:05
             ' ends the string with "193005".
-            rv.MsgParamListParameters.Add("SessionTime", sessionTime.ToString("yyyyMMddHHmmss"))
+            rv.MsgParamListParameters.Add("SessionTime", sessionTime.ToString(MsgBuilder.LTY_DATE_FORMAT))
             rv.MsgParamListParameters.Add("RatingType", String.Join("|", ratingTypes.ToArray))
 
 

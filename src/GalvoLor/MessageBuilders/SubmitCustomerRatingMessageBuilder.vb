@@ -40,7 +40,7 @@ Namespace GalvoLor.MessageBuilders
             If customerRating.SessionTime.HasValue Then
                 ' Same yyyyMMddHHmmss format as the request builders. HH gives a 24-hour clock, so
                 ' 7 pm is written as 19.
-                rv.MsgParamListParameters.Add("SessionTime", customerRating.SessionTime.Value.ToString("yyyyMMddHHmmss"))
+                rv.MsgParamListParameters.Add("SessionTime", customerRating.SessionTime.Value.ToString(MsgBuilder.LTY_DATE_FORMAT))
             End If
 
             If customerRating.Score.HasValue Then

@@ -116,10 +116,10 @@ Namespace GalvoLor.MessageParsers.CustomerRatings
                     ' read.
                     If String.IsNullOrEmpty(rating.RatingType) Then
                         If dataItemType = "FoodRating" Then
-                            rating.RatingType = "FOOD"
+                            rating.RatingType = CustomerRatingTypes.ExperienceFood
 
                         ElseIf dataItemType = "ExperienceRating" Then
-                            rating.RatingType = "EXPERIENCE"
+                            rating.RatingType = CustomerRatingTypes.ExperienceOverall
 
                         End If
 
