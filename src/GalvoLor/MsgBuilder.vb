@@ -1269,79 +1269,79 @@ Namespace GalvoLor
 
             xmlw.WriteStartElement("CalrevelDataNode")
 
-        ' Build the Transaction Items
-        For Each lti As LoyaltyTransactionItem In .TransItems
+            ' Build the Transaction Items
+            For Each lti As LoyaltyTransactionItem In .TransItems
 
-          aryItem = New Microsoft.VisualBasic.Collection()
-          aryItem.Add("ItemGroup")
-          If lti.ItemGroup IsNot Nothing Then
-            aryItem.Add(lti.ItemGroup)
-          Else
-            aryItem.Add(String.Empty)
-          End If
+              aryItem = New Microsoft.VisualBasic.Collection()
+              aryItem.Add("ItemGroup")
+              If lti.ItemGroup IsNot Nothing Then
+                aryItem.Add(lti.ItemGroup)
+              Else
+                aryItem.Add(String.Empty)
+              End If
 
-          aryItem.Add("ItemCode")
-          If lti.ItemCode IsNot Nothing Then
-            aryItem.Add(lti.ItemCode)
-          Else
-            aryItem.Add(String.Empty)
-          End If
+              aryItem.Add("ItemCode")
+              If lti.ItemCode IsNot Nothing Then
+                aryItem.Add(lti.ItemCode)
+              Else
+                aryItem.Add(String.Empty)
+              End If
 
-          aryItem.Add("Qty")
-          If lti.QtyTaken > 0 Then
-            aryItem.Add(lti.QtyTaken)
-          Else
-            aryItem.Add(String.Empty)
-          End If
+              aryItem.Add("Qty")
+              If lti.QtyTaken > 0 Then
+                aryItem.Add(lti.QtyTaken)
+              Else
+                aryItem.Add(String.Empty)
+              End If
 
-          aryItem.Add("RecognitionId")
-          If lti.RecognitionID > 0 Then
-            aryItem.Add(lti.RecognitionID)
-          Else
-            aryItem.Add(String.Empty)
-          End If
+              aryItem.Add("RecognitionId")
+              If lti.RecognitionID > 0 Then
+                aryItem.Add(lti.RecognitionID)
+              Else
+                aryItem.Add(String.Empty)
+              End If
 
-          ' FILM INSERTION
-          If TypeOf lti Is LoyaltyTransactionTicket Then
-            Ltt = CType(lti, LoyaltyTransactionTicket)
+              ' FILM INSERTION
+              If TypeOf lti Is LoyaltyTransactionTicket Then
+                Ltt = CType(lti, LoyaltyTransactionTicket)
 
-            aryItem.Add("FilmID")
-            If Ltt.FilmID IsNot Nothing Then
-              aryItem.Add(Ltt.FilmID)
-            Else
-              aryItem.Add(String.Empty)
-            End If
+                aryItem.Add("FilmID")
+                If Ltt.FilmID IsNot Nothing Then
+                  aryItem.Add(Ltt.FilmID)
+                Else
+                  aryItem.Add(String.Empty)
+                End If
 
-            aryItem.Add("FilmFormat")
-            If Ltt.FilmFormat <> Nothing Then
-              aryItem.Add(Ltt.FilmFormat)
-            Else
-              aryItem.Add(String.Empty)
-            End If
+                aryItem.Add("FilmFormat")
+                If Ltt.FilmFormat <> Nothing Then
+                  aryItem.Add(Ltt.FilmFormat)
+                Else
+                  aryItem.Add(String.Empty)
+                End If
 
-            aryItem.Add("SessionShowTime")
-            If Ltt.Showtime <> New Date Then
-              aryItem.Add(Ltt.Showtime.ToString(LTY_DATE_FORMAT))
-            Else
-              aryItem.Add(String.Empty)
-            End If
+                aryItem.Add("SessionShowTime")
+                If Ltt.Showtime <> New Date Then
+                  aryItem.Add(Ltt.Showtime.ToString(LTY_DATE_FORMAT))
+                Else
+                  aryItem.Add(String.Empty)
+                End If
 
-            aryItem.Add("SessionEndTime")
-            If Ltt.SessionEndTime <> New Date Then
-              aryItem.Add(Ltt.SessionEndTime.ToString(LTY_DATE_FORMAT))
-            Else
-              aryItem.Add(String.Empty)
-            End If
+                aryItem.Add("SessionEndTime")
+                If Ltt.SessionEndTime <> New Date Then
+                  aryItem.Add(Ltt.SessionEndTime.ToString(LTY_DATE_FORMAT))
+                Else
+                  aryItem.Add(String.Empty)
+                End If
 
-          End If
+              End If
 
               ' Build DataItemNodes
               _xmlConstructor.BuildDataItem("Item", aryItem, xmlw)
-        Next
+            Next
 
-              xmlw.WriteEndElement()
-            End Using
+            xmlw.WriteEndElement()
           End Using
+        End Using
 
       End With
 
